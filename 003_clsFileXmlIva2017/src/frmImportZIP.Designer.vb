@@ -44,5 +44,5 @@ Partial Class frmImportZIP
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents Pbar As System.Windows.Forms.ProgressBar
+    Public WithEvents Pbar As System.Windows.Forms.ProgressBar
 End Class
