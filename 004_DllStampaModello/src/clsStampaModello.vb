@@ -10,7 +10,7 @@ Public Class clsStampaModello
     Dim StrTmp As String = Environment.GetEnvironmentVariable("TEMP")
     Dim PathModelli As String = ""
     Dim FrmL As frmLista = New frmLista
-    Dim frmProg As frmProgresso = New frmProgresso
+    Dim frmProg As frmImportZIP = New frmImportZIP
 
     ''' <summary>
     ''' True only when 1.pdf, 2.pdf and 3.pdf are all in the folder; it stops at the first one
