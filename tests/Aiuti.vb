@@ -33,11 +33,20 @@ Module Aiuti
     End Function
 
     ''' <summary>
+    ''' Starts one of the programs under Mono, as the README does.
+    ''' </summary>
+    Public Function Avvia(Programma As String, Argomenti As String) As Process
+        Dim Info As New ProcessStartInfo("mono", """" & Path.Combine(CartellaTest, Programma) & """ " & Argomenti) With {.UseShellExecute = False}
+        Info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(Info)
+    End Function
+
+    ''' <summary>
     ''' Waits up to 30 seconds for a window whose title is exactly Titolo.
     ''' </summary>
     Public Function AttendiFinestra(Titolo As String) As String
         For Tentativo As Integer = 1 To 60
-            Dim Trovata As String = Esegui("xdotool", "search --name ""^" & Titolo & "$""")
+            Dim Trovata As String = Esegui("xdotool", "search --onlyvisible --name ""^" & Titolo & "$""")
             If Trovata <> "" Then Return Trovata.Split(ControlChars.Lf)(0)
             Threading.Thread.Sleep(500)
         Next

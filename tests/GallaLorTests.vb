@@ -11,9 +11,7 @@ Public Class GallaLorTests
     ''' program must still be open.
     ''' </summary>
     Private Sub FinoAlRifiuto(Argomenti As String, Dialogo As String, File As String, Verifica As Action)
-        Dim Info As New ProcessStartInfo("mono", """" & Path.Combine(CartellaTest, "GallaLor.exe") & """ " & Argomenti) With {.UseShellExecute = False}
-        Info.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using GallaLor As Process = Process.Start(Info)
+        Using GallaLor As Process = Avvia("GallaLor.exe", Argomenti)
             Try
                 Dim Finestra As String = AttendiFinestra(Dialogo)
                 Assert.NotEqual("", Finestra)

@@ -12,12 +12,16 @@ End Interface
 Public Class IVAPeriodica2017Tests
 
     <Fact>
-    Public Sub Conversioni_CreaTabelleEColonneUnaVoltaSola()
+    Public Sub Avvio_ConverteIlDatabaseEMostraLeOpzioni()
         Dim File As String = NuovoDatabase()
-        Base = New ADODB.Connection
-        Base.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & File)
-
-        Assert.True(Conversioni())
+        SaveSetting("IVAPeriodica2017", "Costanti", "Connessione", File)
+        Using Programma As Process = Avvia("IVAPeriodica2017.exe", "")
+            Try
+                Assert.NotEqual("", AttendiFinestra("Opzioni avanzate per Dike 6"))
+            Finally
+                Programma.Kill()
+            End Try
+        End Using
         Dim Schema As String = Sqlite(File, ".schema")
         For Each Tabella As String In {"PROGRESSIVOINVIO", "OPZIONI", "FILECREATI", "RICEVUTE"}
             Assert.Contains("CREATE TABLE " & Tabella & " (", Schema)
@@ -28,6 +32,8 @@ Public Class IVAPeriodica2017Tests
         Dim Rilascio As String = Format(Versione.Major, "000") & "|" & Format(Versione.Minor, "000") & "|" & Format(Versione.Revision, "000")
         Assert.Equal(Rilascio, Sqlite(File, "SELECT * FROM _RELEASE;"))
 
+        Base = New ADODB.Connection
+        Base.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & File)
         Assert.True(Conversioni())
         Base.Close()
         Assert.Equal(Schema, Sqlite(File, ".schema"))
@@ -48,6 +54,7 @@ Public Class IVAPeriodica2017Tests
         Clic(Finestra.optSC)
         Assert.Equal("SH_F", Finestra.txtComando.Text)
         Finestra.cmdOk.PerformClick()
+        Application.DoEvents()
         Assert.Equal("SH_F", GetSetting("IVAPeriodica2017", "Costanti", "ComandoDike6"))
 
         SaveSetting("IVAPeriodica2017", "Costanti", "ComandoDike6", "dike6 /firma")
@@ -59,6 +66,7 @@ Public Class IVAPeriodica2017Tests
         Clic(Finestra.OptRemota)
         Assert.Equal("SH_FR", Finestra.txtComando.Text)
         Finestra.cmdOk.PerformClick()
+        Application.DoEvents()
         Assert.Equal("SH_FR", GetSetting("IVAPeriodica2017", "Costanti", "ComandoDike6"))
     End Sub
 
