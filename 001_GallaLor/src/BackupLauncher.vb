@@ -59,7 +59,7 @@ Module BackupLauncher
                     RETE = ""
 
                 Case "TS2018"
-                    Versione = GetSetting("TesseraSanitariaMA2017", "Costanti", "Versione", "")
+                    Versione = GetSetting("TesseraSanitariaMA2018", "Costanti", "Versione", "")
                     Connessione = GetSetting("TesseraSanitariaMA2018", "Costanti", "Connessione", "")
                     Connessione = Replace(Connessione, "\Dati.mdb", "")
                     RETE = ""
