@@ -54,14 +54,19 @@ Namespace ADODB
         End Sub
 
         ''' <summary>
-        ''' Jet's "SELECT TOP n" becomes SQLite's "LIMIT n".
+        ''' Jet's "SELECT TOP n" becomes SQLite's "LIMIT n"; Valori are bound to the "?" in order.
         ''' </summary>
-        Friend Function NuovoComando(Sql As String) As SqliteCommand
+        Friend Function NuovoComando(Sql As String, Optional Valori As IEnumerable(Of Object) = Nothing) As SqliteCommand
             Dim Top As Match = Regex.Match(Sql, "^\s*SELECT\s+TOP\s+(\d+)\s+", RegexOptions.IgnoreCase)
             If Top.Success Then Sql = "SELECT " & Sql.Substring(Top.Length) & " LIMIT " & Top.Groups(1).Value
             Dim Cmd As SqliteCommand = Sqlite.CreateCommand()
             Cmd.CommandText = Sql
             Cmd.CommandTimeout = CommandTimeout
+            If Valori IsNot Nothing Then
+                For Each Valore As Object In Valori
+                    Cmd.Parameters.Add(New SqliteParameter With {.Value = Valore})
+                Next
+            End If
             Return Cmd
         End Function
     End Class
@@ -165,10 +170,7 @@ Namespace ADODB
                 If Not Regex.IsMatch(Sql, "^\s*SELECT\s", RegexOptions.IgnoreCase) Then Sql = "SELECT * FROM " & Sql
             End If
             Tabella = Regex.Match(Sql, "\sFROM\s+\[?(\w+)", RegexOptions.IgnoreCase).Groups(1).Value
-            Using Cmd As SqliteCommand = Connessione.NuovoComando(Sql)
-                For Each Valore As Object In Valori
-                    Cmd.Parameters.Add(New SqliteParameter With {.Value = Valore})
-                Next
+            Using Cmd As SqliteCommand = Connessione.NuovoComando(Sql, Valori)
                 Using Lettore As SqliteDataReader = Cmd.ExecuteReader()
                     For i As Integer = 0 To Lettore.FieldCount - 1
                         Dim Dimensione As Match = Regex.Match(Lettore.GetDataTypeName(i), "\((\d+)\)")
@@ -225,10 +227,7 @@ Namespace ADODB
                 Next
                 Sql = "UPDATE [" & Tabella & "] SET " & String.Join(", ", Nomi.ConvertAll(Function(N) N & " = ?")) & " WHERE " & String.Join(" AND ", Condizioni)
             End If
-            Using Cmd As SqliteCommand = Connessione.NuovoComando(Sql)
-                For Each Valore As Object In Valori
-                    Cmd.Parameters.Add(New SqliteParameter With {.Value = Valore})
-                Next
+            Using Cmd As SqliteCommand = Connessione.NuovoComando(Sql, Valori)
                 Cmd.ExecuteNonQuery()
             End Using
             If Nuova Then

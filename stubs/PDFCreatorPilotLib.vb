@@ -49,9 +49,10 @@ Namespace PDFCreatorPilotLib
             Sorgenti.Add(Sorgente)
             For Numero As Integer = 1 To Sorgente.NumberOfPages
                 Dim Pagina As PdfPageBuilder = Documento.AddPage(Sorgente, Numero)
+                Dim Originale As Content.Page = Sorgente.GetPage(Numero)
                 Pagine.Add(Pagina)
-                Altezze.Add(Sorgente.GetPage(Numero).Height)
-                If Not Sorgente.GetPage(Numero).Text.Contains(Avviso) Then SenzaAvviso.Add(Pagina)
+                Altezze.Add(Originale.Height)
+                If Not Originale.Text.Contains(Avviso) Then SenzaAvviso.Add(Pagina)
             Next
         End Sub
 
