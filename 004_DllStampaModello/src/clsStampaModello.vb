@@ -88,7 +88,7 @@ ErroreFile:
         FrmL.lstvLista.Items.Clear()
         ' In Prova mode no rows are read, and every field shows its own index so positions can be
         ' checked on the printed pages.
-        If System.IO.File.Exists(Application.StartupPath & "IVAPeriodica2017.sln") Then
+        If System.IO.File.Exists(Application.StartupPath & "\IVAPeriodica2017.sln") Then
             Prova = True
         End If
         'Controllo esistenza modelli
@@ -236,10 +236,10 @@ ErroreFile:
                 CreaFoglio1()
                 CreaFoglio2(datoV, CFAZSPEZZATO, PIVASPEZZATA, PIVACONTROLLANTE, CFDICHIARANTE, CFSOCDICHIARANTE, CFINCARICATO)
 
-                ' datoT is not cleared between months. A column that is null for this month keeps
-                ' the previous month's value, and a month with no row prints the previous month's
-                ' figures again.
+                ' datoT is cleared for each month, so a null column or a month with no row prints
+                ' empty boxes and never the previous month's figures.
                 For MeseIncrementato As Int16 = MeseI To MeseF
+                    SvuotaCampi(datoT, 0, datoT.Length - 1)
                     Db = New ADODB.Recordset
                     ' A single month (MeseI = MeseF) is matched as a quarter on VP1_TRIMESTRALE. A
                     ' range is matched month by month on VP1_MESE. For example, 1 to 3 gives three
@@ -282,6 +282,7 @@ ErroreFile:
                         If IsDBNull(Db.Fields("VP14_DEBITO").Value) = False Then datoT(19) = Db.Fields("VP14_DEBITO").Value
                         If IsDBNull(Db.Fields("VP14_CREDITO").Value) = False Then datoT(20) = Db.Fields("VP14_CREDITO").Value
                     End If
+                    Db.Close()
                     ' A page 3 is produced on every pass, even when no row matched.
                     CreaFoglio3(datoT, CFAZSPEZZATO)
                 Next MeseIncrementato
@@ -416,6 +417,8 @@ PROC_ERR:
             Kill(NomeFile)
         End If
         FileP.SaveToFile(NomeFile, False)
+        ' A page that could not be saved is not listed, and there is nothing to wait for.
+        If IO.File.Exists(NomeFile) = False Then Exit Sub
         TmpListViewItem.Text = (NomeFile)
         ' The subitem holds the page's zero-based position, so the third saved page shows "002".
         itm.Text = Format(FrmL.lstvLista.Items.Count, "000")
@@ -594,9 +597,8 @@ PROC_ERR:
         End If
 
 
-        ' Dato(2) and Dato(3) must be numeric text. An empty value raises a conversion error, and
-        ' 0 leaves the boxes blank.
-        If CInt(Dato(2)) <> 0 Then
+        ' Dato(2) and Dato(3) are numeric text. An empty value or 0 leaves the boxes blank.
+        If Val(Dato(2)) <> 0 Then
             If Len(Dato(2)) = 1 Then
                 Dato(2) = "0" & Dato(2)
             End If
@@ -606,7 +608,7 @@ PROC_ERR:
             End If
         End If
 
-        If CInt(Dato(3)) <> 0 Then
+        If Val(Dato(3)) <> 0 Then
             PDFCopertina.ShowTextAt(244, 160, Dato(3))
         End If
 
