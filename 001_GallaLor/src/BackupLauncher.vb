@@ -297,8 +297,8 @@ Module BackupLauncher
                 End
             End Try
 
-            ' Unzip returns -1 on failure. On that path only the error is shown: the new folder
-            ' stays as extracted and the old one keeps its timestamp name.
+            ' Unzip returns -1 on failure. On that path the error is shown and the partly
+            ' extracted folder is rolled back, as for an archive without the database file.
             If (zip.Unzip(Connessione) <> -1) Then
                 Select Case Programma
                     Case "F"
@@ -508,6 +508,7 @@ Module BackupLauncher
                 End Select
             Else
                 MsgBox(zip.LastErrorText)
+                RipristinaErrore(Connessione, PATHDESTINAZIONE)
             End If
             ' Reached after success, after a rollback, or after an Unzip failure; the application
             ' ends in every case.
