@@ -169,6 +169,7 @@ uscita:
 		VerificaEsistenzaTabella = True
 		Try
 			RsTest.Open("Select TOP 1 * FROM " & NOME & "", Base)
+			RsTest.Close()
 		Catch ex As Exception
 			VerificaEsistenzaTabella = False
 		End Try
