@@ -97,6 +97,7 @@ Public Class StampaModelloTests
         Dim Lavoro As New Threading.Thread(Sub() Call New clsStampaModello().IniziaStampa(Modelli, "1", File, "A1", 1, 1)) With {.IsBackground = True}
         Lavoro.Start()
         For Tentativo As Integer = 1 To 6
+            If Lavoro.Join(0) Then Exit For
             Dim Finestra As String = AttendiFinestra("Gestione errore")
             If Finestra = "" Then Exit For
             Esegui("xdotool", "windowfocus --sync " & Finestra & " key Return")
