@@ -105,7 +105,7 @@ errori:
 			Base.Open()
 		End If
 
-		If VerifiEsistenzaCampo("MODELLO", "PROGRESSIVOINVIO") = False Then
+		If VerificaEsistenzaCampo("MODELLO", "PROGRESSIVOINVIO") = False Then
 			Base.Close()
 			Base.Open()
 			Base.Execute("ALTER TABLE MODELLO ADD COLUMN PROGRESSIVOINVIO Long")
@@ -113,7 +113,7 @@ errori:
 			Base.Open()
 		End If
 
-		If VerifiEsistenzaCampo("MODELLO", "INVIODAPROGRAMMA") = False Then
+		If VerificaEsistenzaCampo("MODELLO", "INVIODAPROGRAMMA") = False Then
 			Base.Close()
 			Base.Open()
 			Base.Execute("ALTER TABLE MODELLO ADD COLUMN INVIODAPROGRAMMA BIT")
@@ -124,7 +124,7 @@ errori:
 	End Sub
 	Private Sub Conversione0106()
 
-		If VerifiEsistenzaCampo("OPZIONI", "ENTRATELMF") = False Then
+		If VerificaEsistenzaCampo("OPZIONI", "ENTRATELMF") = False Then
 			Base.Close()
 			Base.Open()
 			Base.Execute("ALTER TABLE OPZIONI ADD COLUMN ENTRATELMF TEXT (255)")
@@ -180,7 +180,7 @@ uscita:
 	''' Returns True only if every listed column can be selected together. One missing column gives
 	''' False. The connection is reopened with a 120 second timeout first.
 	''' </summary>
-	Public Function VerifiEsistenzaCampo(ByVal Tabella As String, ByVal ParamArray Campo() As Object) As Boolean
+	Public Function VerificaEsistenzaCampo(ByVal Tabella As String, ByVal ParamArray Campo() As Object) As Boolean
 		On Error Resume Next
 		Dim ControlloPrincipale As New ADODB.Recordset, ST As String, X As Integer, ListaCampi As String = ""
 

@@ -66,7 +66,7 @@ ErroreFile:
     ''' Returns False only when a template is missing. Otherwise it queues the cover, the header
     ''' page and one page 3 per month from MeseI to MeseF, in that order.
     ''' </summary>
-    Public Function IniziaStampa(Path As String, Idc As String, ConnnessioneVista As String, CodiceAzienda As String, MeseI As Int16, MeseF As Int16) As Boolean
+    Public Function IniziaStampa(Path As String, Idc As String, ConnessioneVista As String, CodiceAzienda As String, MeseI As Int16, MeseF As Int16) As Boolean
         On Error GoTo PROC_ERR
         IniziaStampa = True
         Dim datoV(14) As String
@@ -83,7 +83,7 @@ ErroreFile:
         'Imposto PDFCREATOR inserendovi la stringa relativa al percorso della cartella nella quale sono presenti modelli
         PathModelli = Path
         'verifico esistenza db di riferimento e imposto database
-        ApriDataBase(ConnnessioneVista)
+        ApriDataBase(ConnessioneVista)
         'svuoto la listview
         FrmL.lstvLista.Items.Clear()
         ' In Prova mode no rows are read, and every field shows its own index so positions can be
