@@ -39,7 +39,6 @@ Public Class BasicAuthenticationInspector
 	Private ReadOnly _authorization As String
 
 	Public Sub New(ByVal username As String, ByVal password As String)
-		MyBase.New()
 		' The header is built once. For example "user" and "pw" give "Basic dXNlcjpwdw==".
 		_authorization = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(String.Format("{0}:{1}", username, password)))
 	End Sub

@@ -253,9 +253,6 @@ ErroreFile:
                         If IsDBNull(Db.Fields("VP_MOD_N").Value) = False Then
                             datoT(1) = Db.Fields("VP_MOD_N").Value
                         End If
-                        If IsDBNull(Db.Fields("VP_MOD_N").Value) = False Then
-                            datoT(1) = Db.Fields("VP_MOD_N").Value
-                        End If
 
                         If IsDBNull(Db.Fields("VP1_MESE").Value) = False Then datoT(2) = Db.Fields("VP1_MESE").Value
                         If IsDBNull(Db.Fields("VP1_TRIMESTRALE").Value) = False Then datoT(3) = Db.Fields("VP1_TRIMESTRALE").Value
@@ -406,7 +403,6 @@ PROC_ERR:
         NomeFile = Replace(NomeFile, "\", "")
         NomeFile = Replace(NomeFile, ":", "")
         NomeFile = Replace(NomeFile, ".", "")
-        NomeFile = Replace(NomeFile, ".", "")
         NomeFile = Replace(NomeFile, " ", "")
         'Aggiungo campi Pdf00
         NomeFile = Trim(NomeFile) & "PDF00.pdf"
@@ -419,7 +415,7 @@ PROC_ERR:
         FileP.SaveToFile(NomeFile, False)
         ' A page that could not be saved is not listed, and there is nothing to wait for.
         If IO.File.Exists(NomeFile) = False Then Exit Sub
-        TmpListViewItem.Text = (NomeFile)
+        TmpListViewItem.Text = NomeFile
         ' The subitem holds the page's zero-based position, so the third saved page shows "002".
         itm.Text = Format(FrmL.lstvLista.Items.Count, "000")
         TmpListViewItem.SubItems.Add(itm)
@@ -462,7 +458,7 @@ PROC_ERR:
         Dim PDFCopertina As New PDFCreatorPilotLib.PDFDocument4
         PDFCopertina.SetLicenseData("ExampleLicensee", "YOUR-LICENSE-KEY")
         PDFCopertina.Open(PathModelli & "\1.pdf", "")
-        Dim font As Int32 = PDFCopertina.AddFont("Lucida Console", False, False, False, False, CType(1, PDFCreatorPilotLib.fontCharset))
+        Dim font As Int32 = PDFCopertina.AddFont("Lucida Console", False, False, False, False, PDFCreatorPilotLib.fontCharset.DEFAULT_CHARSET)
         PDFCopertina.UseFont(font, 8)
         SalvaFile(PDFCopertina)
     End Sub
@@ -477,7 +473,7 @@ PROC_ERR:
         PDFCopertina.SetLicenseData("ExampleLicensee", "YOUR-LICENSE-KEY")
         PDFCopertina.Open(PathModelli & "\2.pdf", "")
         Dim X As Int16
-        Dim font As Int32 = PDFCopertina.AddFont("Lucida Console", False, False, False, False, CType(1, PDFCreatorPilotLib.fontCharset))
+        Dim font As Int32 = PDFCopertina.AddFont("Lucida Console", False, False, False, False, PDFCreatorPilotLib.fontCharset.DEFAULT_CHARSET)
         PDFCopertina.UseFont(font, 8)
         '(2)	Stringa iniziale CF:
         'Codice che identifica la società o associazione o individualmente il contribuente.
@@ -578,7 +574,7 @@ PROC_ERR:
         PDFCopertina.SetLicenseData("ExampleLicensee", "YOUR-LICENSE-KEY")
         PDFCopertina.Open(PathModelli & "\3.pdf", "")
         Dim X As Int16
-        Dim font As Int32 = PDFCopertina.AddFont("Lucida Console", False, False, False, False, CType(1, PDFCreatorPilotLib.fontCharset))
+        Dim font As Int32 = PDFCopertina.AddFont("Lucida Console", False, False, False, False, PDFCreatorPilotLib.fontCharset.DEFAULT_CHARSET)
         PDFCopertina.UseFont(font, 8)
         '(2)	Stringa iniziale CF del contribuente:
         'Codice che identifica la società o associazione o individualmente il contribuente.
@@ -613,7 +609,7 @@ PROC_ERR:
         End If
 
         PDFCopertina.ShowTextAt(352, 160, DaBooleanAX(Dato(4)))
-        PDFCopertina.ShowTextAt(474, 160, (Dato(5)))
+        PDFCopertina.ShowTextAt(474, 160, Dato(5))
 
 
         'Inserimento valori
@@ -649,9 +645,9 @@ PROC_ERR:
         PDFCopertina.ShowTextAt(537, 328, RestituisciDecimale(Dato(13)))
         PDFCopertina.ShowTextAt(552, 328, RestituisciCentesimo(Dato(13)))
 
-        PDFCopertina.ShowTextAt(474, 353, FormattaADestra(RestituisciIntero((Dato(14))), 11, 0, True))
-        PDFCopertina.ShowTextAt(537, 353, RestituisciDecimale((Dato(14))))
-        PDFCopertina.ShowTextAt(552, 353, RestituisciCentesimo((Dato(14))))
+        PDFCopertina.ShowTextAt(474, 353, FormattaADestra(RestituisciIntero(Dato(14)), 11, 0, True))
+        PDFCopertina.ShowTextAt(537, 353, RestituisciDecimale(Dato(14)))
+        PDFCopertina.ShowTextAt(552, 353, RestituisciCentesimo(Dato(14)))
 
         PDFCopertina.ShowTextAt(474, 377, FormattaADestra(RestituisciIntero(Dato(15)), 11, 0, True))
         PDFCopertina.ShowTextAt(537, 377, RestituisciDecimale(Dato(15)))
