@@ -311,7 +311,7 @@ PROC_ERR:
         Dim NomeDesktop As String
         Dim ap As New System.Diagnostics.Process
         Dim NomeFileHelp As String
-        Dim NomeFileSenzaEstensione As String
+        Dim CartellaFile As String
         NomeDesktop = Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
         'Creo nome file per salvare stampa!
         Dim numerodifile As Integer = 1
@@ -337,9 +337,9 @@ PROC_ERR:
 
             FileSenzaEstensione = System.IO.Path.GetFileName(NomeFileHelp)
             FileSenzaEstensione = Replace(FileSenzaEstensione, ".pdf", "")
-            NomeFileSenzaEstensione = System.IO.Path.GetDirectoryName(NomeFileHelp)
-            NomeFileSenzaEstensione = NomeFileSenzaEstensione & "\"
-            NomeFile = NomeFileSenzaEstensione & FileSenzaEstensione & "- Copia(" & numerodifile & ").pdf"
+            CartellaFile = System.IO.Path.GetDirectoryName(NomeFileHelp)
+            CartellaFile = CartellaFile & "\"
+            NomeFile = CartellaFile & FileSenzaEstensione & "- Copia(" & numerodifile & ").pdf"
             numerodifile = numerodifile + 1
         Loop
         ' With no queued pages nothing is written; the free-name search above has already run by
