@@ -413,18 +413,13 @@ PROC_ERR:
             Kill(NomeFile)
         End If
         FileP.SaveToFile(NomeFile, False)
-        ' A page that could not be saved is not listed, and there is nothing to wait for.
+        ' A page that could not be saved is not listed, so the list never points at a missing file.
         If IO.File.Exists(NomeFile) = False Then Exit Sub
         TmpListViewItem.Text = NomeFile
         ' The subitem holds the page's zero-based position, so the third saved page shows "002".
         itm.Text = Format(FrmL.lstvLista.Items.Count, "000")
         TmpListViewItem.SubItems.Add(itm)
         FrmL.lstvLista.Items.Add(TmpListViewItem)
-
-        ' Busy-waits until the saved page exists on disk, so the list never points at a file that
-        ' is not there yet.
-        While IO.File.Exists(NomeFile) = False
-        End While
         ' Temp names only change once per second. This pause makes sure the next page gets a
         ' different timestamp and so does not delete and overwrite this one.
         System.Threading.Thread.Sleep(1000)
